@@ -70,7 +70,7 @@ Public Class iListen2
 
         ' The designer sets TransparencyKey to Black, so a black background is see-through. "no"
         ' clears the key.
-        If config.value("transparent").tolower = "no" Then
+        If LCase(config.value("transparent")) = "no" Then
             Me.TransparencyKey = Nothing
         End If
 
@@ -304,7 +304,7 @@ Public Class iListen2
             sReturn &= songData.Item(i).ToString & " - "
         Next i
         ' Drops the trailing " - ", e.g. "A - B - " becomes "A - B".
-        If sReturn.Length > 4 Then sReturn = sReturn.Substring(0, sReturn.Length - 3)
+        If sReturn.Length > 0 Then sReturn = sReturn.Substring(0, sReturn.Length - 3)
 
         Return sReturn
 

@@ -66,6 +66,11 @@ Public Class OverlayTests
             Assert.Equal(Color.Black.ToArgb, overlay.BackColor.ToArgb)
             Assert.True(overlay.TransparencyKey.IsEmpty)
             overlay.Dispose()
+            File.WriteAllLines(settingsFile, {"font-family=Tahoma", "font-size=9", "font-style=bold", "color=Yellow", "bgColor=Black"})
+            overlay = StartOverlay()
+            Assert.Equal(Color.Black.ToArgb, overlay.TransparencyKey.ToArgb)
+            Assert.Equal(&H80, iListen2.GetWindowLong(overlay.Handle.ToInt32, -20) And &H80)
+            overlay.Dispose()
         Finally
             File.WriteAllText(settingsFile, shipped)
         End Try
