@@ -55,7 +55,7 @@ Public Class iListen2
         'hides form
         Me.Left = 0
         ' Starts entirely above the screen; fade_timer slides it down one pixel per tick.
-        Me.Top = 0 - Me.Height
+        Me.Top = -Me.Height
 
         config.readSettings()
         Me.setupVars()
@@ -195,10 +195,10 @@ Public Class iListen2
     ''' </summary>
     Private Function setupVars()
 
-        Dim d_fontFamily As String = CType(config.value("font-family"), String)
-        Dim d_fontSize As Integer = CType(config.value("font-size"), Integer)
-        Dim d_fontStyle As String = CType(config.value("font-style"), String)
-        Dim d_fontColor As String = CType(config.value("color"), String)
+        Dim d_fontFamily As String = config.value("font-family")
+        Dim d_fontSize As Integer = config.value("font-size")
+        Dim d_fontStyle As String = config.value("font-style")
+        Dim d_fontColor As String = config.value("color")
 
         Dim actualFontStyle As FontStyle = FontStyle.Regular
 
@@ -275,8 +275,8 @@ Public Class iListen2
         Dim stringSize As SizeF = g.MeasureString(f_drawString, Me.draw_font)
 
         ' The form takes the measured text size, so it must be resized before centering.
-        Me.Height = stringSize.Height - 0
-        Me.Width = stringSize.Width - 0
+        Me.Height = stringSize.Height
+        Me.Width = stringSize.Width
 
         Me.centerForm()
 
